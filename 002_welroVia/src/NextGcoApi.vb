@@ -18,6 +18,7 @@ Public Class NextGcoApi
         NaoAplicavel
         Finalizado
         Preparacao
+        genMotOriTSW
     End Enum
 
 

@@ -28,6 +28,7 @@ Public Class Settings
     Public Enum EnumTipoLog
         EmErro = 0
         EmDebug = 1
+        Debug = EmDebug
     End Enum
 
     Public Sub New()
@@ -54,7 +55,7 @@ Public Class Settings
             End If
         End Get
     End Property
-    Public ReadOnly Property ConnectionString(ByVal Empresa As String) As String
+    Default Public ReadOnly Property ConnectionString(ByVal Empresa As String) As String
         Get
             Dim cs As SqlClient.SqlConnectionStringBuilder = New SqlClient.SqlConnectionStringBuilder
             Dim DataBase As String = String.Empty
