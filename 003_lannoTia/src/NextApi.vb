@@ -61,15 +61,37 @@ Public Class NextApi
 
 #Region "Familias"
 
-    Public Function FamiliasGet(CodArtigo As String) As EGRFamilias Implements INextApi.FamiliasGet
+    Public Function FamiliasGet(Empresa As String) As EGRFamilias Implements INextApi.FamiliasGet
         Dim Familias As New EGRFamilias
         Dim oList As New List(Of EGRFamilia)
         Dim oFamilia As EGRFamilia = Nothing
 
         mLog.LogInfo("FamiliasGet Inicio", EventLogEntryType.Warning, 21400, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
+        Familias.resType = EGRResult.EnumResultType.success
+        Familias.resMessage = ""
+        Familias.Familias = oList
         Try
-
+            Dim oRes As welroVia.Result = mConnArt.ActivaEmpresa(Empresa)
+            If oRes.resType <> welroVia.Result.EnumResultType.success Then
+                Familias.resType = EGRResult.EnumResultType.error
+                Familias.resMessage = oRes.resMessage
+            Else
+                For Each Familia As lanmeTro.velvovo_EGR_WS_FamiliasPaginados_Get_Result In mConnArt.FamiliasGet()
+                    oFamilia = New EGRFamilia
+                    With oFamilia
+                        .Codigo = Familia.Codigo
+                        .Nome = Familia.Nome
+                        .Grupo = Familia.Grupo
+                    End With
+                    oList.Add(oFamilia)
+                Next
+            End If
         Catch Exp As Exception
+            Familias.resType = EGRResult.EnumResultType.error
+            Familias.resMessage = "FamiliasGet Erro : " & Exp.Message
+            If Not IsNothing(Exp.InnerException) Then
+                Familias.resMessage &= vbNewLine & "Inner : " & Exp.InnerException.Message
+            End If
             mLog.LogInfo("FamiliasGet Erro: " & Exp.Message, EventLogEntryType.Error, 21400, True)
         End Try
         mLog.LogInfo("FamiliasGet Fim", EventLogEntryType.Warning, 21400, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
