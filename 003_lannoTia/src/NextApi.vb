@@ -314,8 +314,73 @@ Public Class NextApi
     Public Function DocumentoUpd(Empresa As String, ByRef Doc As EGRDocumentoComercial) As EGRResult Implements INextApi.DocumentoUpd
 
         Dim oResult As New EGRResult(EGRResult.EnumResultType.success, "")
+        Dim oApiDoc As Object = Nothing
+        Dim oRes As welroVia.Result = Nothing
+        Dim error_ As Integer = 0
+        Dim sMsg As String = ""
 
         mLog.LogInfo("DocumentoUpd Inicio", EventLogEntryType.Warning, 22300, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
+        Try
+
+            If IsNothing(Doc) Then
+                oResult.resType = EGRResult.EnumResultType.error
+                oResult.resMessage = "Documento não está alocado "
+                mLog.LogInfo("DocumentoUpd Erro : " & oResult.resMessage, EventLogEntryType.Error, 22300, True)
+            End If
+
+            If oResult.resType = EGRResult.EnumResultType.success Then
+                oRes = mConnDoc.ApiInicializar(Empresa)
+                If oRes.resType <> welroVia.Result.EnumResultType.success Then
+                    oResult.resType = EGRResult.EnumResultType.error
+                    oResult.resMessage = oRes.resMessage
+                    mLog.LogInfo("DocumentoUpd Erro : " & oResult.resMessage, EventLogEntryType.Error, 22300, True)
+                End If
+            End If
+
+            If oResult.resType = EGRResult.EnumResultType.success Then
+                oApiDoc = mConnDoc.DocComAlocar
+                If IsNothing(oApiDoc) Then
+                    oResult.resType = EGRResult.EnumResultType.error
+                    oResult.resMessage = "Não foi possivel alocar Documento comercial"
+                    mLog.LogInfo("DocumentoUpd Erro : " & oResult.resMessage, EventLogEntryType.Error, 22300, True)
+                End If
+            End If
+
+            If oResult.resType = EGRResult.EnumResultType.success Then
+                error_ = oApiDoc.Ler(Doc.Cab.Tipo, Doc.Cab.Numero, Doc.Cab.Serie, Doc.Cab.Ano)
+                If error_ <> 0 Then
+                    oResult.resType = EGRResult.EnumResultType.error
+                    oResult.resMessage = oApiDoc.UltimaMensagem
+                    mLog.LogInfo("DocumentoUpd Erro : " & oResult.resMessage, EventLogEntryType.Error, 22300, True)
+                End If
+            End If
+
+            If oResult.resType = EGRResult.EnumResultType.success Then
+                oResult = CopyFromCabContratoToCabApi(Doc, oApiDoc)
+            End If
+
+            If oResult.resType = EGRResult.EnumResultType.success Then
+                ' Not created (bCriar False): the API stores the changed header with Alterar.
+                If mConnDoc.DocumentoFinalizar(oApiDoc, welroVia.NextGcoApi.NextOrigemDocumento.genMotOriTSW, False, False, sMsg) Then
+                    oResult = CopyFromCabApiToCabContrato(oApiDoc, Doc)
+                Else
+                    oResult.resType = EGRResult.EnumResultType.error
+                    oResult.resMessage = sMsg
+                    mLog.LogInfo("DocumentoUpd Erro : " & oResult.resMessage, EventLogEntryType.Error, 22300, True)
+                End If
+            End If
+
+        Catch exp As Exception
+            oResult.resType = EGRResult.EnumResultType.error
+            oResult.resMessage = "DocumentoUpd Erro : " & exp.Message
+            If Not IsNothing(exp.InnerException) Then
+                oResult.resMessage &= vbNewLine & "Inner : " & exp.InnerException.Message
+            End If
+            mLog.LogInfo(oResult.resMessage, EventLogEntryType.Error, 22300, True)
+        Finally
+            mConnDoc.DocComLibertar(oApiDoc)
+            mConnDoc.ApiFinalizar()
+        End Try
 
         mLog.LogInfo("DocumentoUpd Fim", EventLogEntryType.Warning, 22300, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
 
@@ -504,8 +569,8 @@ Public Class NextApi
                 oResult = CopyFromLinhasContratoEmStringToLinhasApi(Doc, oApiDoc, linhas)
             End If
 
-            mLog.LogInfo("XXXX  0 -" & oApiDoc.cab.Sector & "-" & oApiDoc.cab.Serie & "-" & oApiDoc.cab.Terceiro & "-" & oApiDoc.cab.TipoDocumento, EventLogEntryType.Information, 22800, True)
             If oResult.resType = EGRResult.EnumResultType.success Then
+                mLog.LogInfo("XXXX  0 -" & oApiDoc.cab.Sector & "-" & oApiDoc.cab.Serie & "-" & oApiDoc.cab.Terceiro & "-" & oApiDoc.cab.TipoDocumento, EventLogEntryType.Information, 22800, True)
 
                 mLog.LogInfo("DocumentoInsEx Finalizar Documento Inicio ", EventLogEntryType.Information, 22800, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
                 oApiDoc.Origem = welroVia.NextGcoApi.NextOrigemDocumento.genMotOriTSW
