@@ -56,6 +56,9 @@ Public Class BaseDadosTests
             Assert.Equal(EGRResult.EnumResultType.success, Resultado.resType)
             Assert.Equal({"2025 FAC 1 9", "2026 ENC 1 7", "2026 ENC 2 2", "2026 FAC 1 3", "2026 FAC 1 5"},
                          Resultado.Docs.Select(Function(d) d.Ano & " " & d.Tipo & " " & d.Serie & " " & d.Numero))
+            Sql("GRILOESP", "DELETE FROM DOCGCCAB")
+            Sql("GRILOESP", "INSERT INTO DOCGCCAB (TPDOC, SERIE, ANO, NNUMDOC, PROCESSO) VALUES (@p0, @p1, @p2, @p3, @p4)", "FAC", "E", 2026, 1, "P1")
+            Assert.Equal("E", Api.DocumentosDoProcessoGet("GRILOESP", "P1").Docs.Single.Serie)
             Dim Desconhecido = Api.DocumentosDoProcessoGet("GRILO", "NAO-EXISTE")
             Assert.Equal(EGRResult.EnumResultType.success, Desconhecido.resType)
             Assert.Empty(Desconhecido.Docs)
@@ -65,8 +68,8 @@ Public Class BaseDadosTests
     <Fact>
     Public Sub CodigoDaMorada_DaOCodigoDaMoradaDoCliente_OuVazio()
         Sql("GRILO", "DELETE FROM MORADAS")
-        For Each Morada In {({"C001", "M1", "Rua A"}), ({"C001", "M2", "Rua B"}), ({"C002", "M3", "Rua A"})}
-            Sql("GRILO", "INSERT INTO MORADAS (TPTERC, TERCEIRO, CDMORADA, MORADA, CDPOSTAL) VALUES (1, @p0, @p1, @p2, '1000-001')", Morada)
+        For Each Morada In {({"C001", "M1", "Rua A", "1000-001"}), ({"C001", "M2", "Rua B", "1000-001"}), ({"C002", "M3", "Rua A", "1000-001"})}
+            Sql("GRILO", "INSERT INTO MORADAS (TPTERC, TERCEIRO, CDMORADA, MORADA, CDPOSTAL) VALUES (1, @p0, @p1, @p2, @p3)", Morada)
         Next
         Dim Sett As New welroVia.Settings
         Using Clientes As New welroVia.Clientes(New welroVia.WinLogger, Sett)
