@@ -9,17 +9,13 @@ Public Class Clientes
     Dim disposed As Boolean = False
 
     Private mDbContexto As NextGcEntities = Nothing
-    Private mSettings As Settings = Nothing
-    Private mLog As WinLogger = Nothing
 
     ''' <summary>
-    ''' Shares the caller's log and settings instead of creating its own.
+    ''' Takes the caller's settings; nothing here writes to the log.
     ''' </summary>
     Sub New(ByRef Log As WinLogger, ByRef sett As Settings)
         MyBase.New()
-        mSettings = sett
-        mLog = Log
-        mDbContexto = New NextGcEntities(mSettings("P"))
+        mDbContexto = New NextGcEntities(sett("P"))
     End Sub
 
     ''' <summary>
