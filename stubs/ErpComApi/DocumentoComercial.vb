@@ -46,10 +46,10 @@ Public Class DocumentoComercial
     Public Function Inserir() As Integer
         SyncLock Guardados
             If Cab.Ano = 0 Then Cab.Ano = Today.Year
-            Cab.NossoNoDocumento = 1 + Guardados.Values.
-                Where(Function(d) d.Cab.TipoDocumento = Cab.TipoDocumento AndAlso d.Cab.Serie = Cab.Serie.Trim AndAlso d.Cab.Ano = Cab.Ano).
-                Select(Function(d) d.Cab.NossoNoDocumento).DefaultIfEmpty(0).Max()
             Cab.Serie = Cab.Serie.Trim
+            Cab.NossoNoDocumento = 1 + Guardados.Values.
+                Where(Function(d) d.Cab.TipoDocumento = Cab.TipoDocumento AndAlso d.Cab.Serie = Cab.Serie AndAlso d.Cab.Ano = Cab.Ano).
+                Select(Function(d) d.Cab.NossoNoDocumento).DefaultIfEmpty(0).Max()
             Guardados(Chave(Cab.TipoDocumento, Cab.Serie, Cab.Ano, Cab.NossoNoDocumento)) = Copia()
         End SyncLock
         Return 0
