@@ -31,9 +31,9 @@ Public Class Artigos
         Try
             If EmpresaCodigo = "" Then EmpresaCodigo = "RENVARIA"
             If EmpresaCodigo <> mActualEmpresa Then
+                Dim NovoContexto As New NextGcEntities(mSettings(EmpresaCodigo))
                 mDbContexto.Dispose()
-                mDbContexto = Nothing
-                mDbContexto = New NextGcEntities(mSettings(EmpresaCodigo))
+                mDbContexto = NovoContexto
                 mActualEmpresa = EmpresaCodigo
             End If
         Catch ex As Exception

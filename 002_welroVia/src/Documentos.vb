@@ -57,11 +57,12 @@ Public Class Documentos
         Try
             If EmpresaCodigo = "" Then EmpresaCodigo = "RENVARIA"
             If EmpresaCodigo <> mActualEmpresa Then
-                ' The old context is disposed before the new connection string is looked up.
-                mDbContexto.Dispose()
-                mDbContexto = Nothing
+                ' The old context is disposed only once the new one is built, so a failed switch
+                ' leaves the current one in place.
                 ConnString = mSettings(EmpresaCodigo)
-                mDbContexto = New NextGcEntities(ConnString)
+                Dim NovoContexto As New NextGcEntities(ConnString)
+                mDbContexto.Dispose()
+                mDbContexto = NovoContexto
                 ' Recorded only after the new context is built, so a failed switch is attempted
                 ' again on the next call.
                 mActualEmpresa = EmpresaCodigo

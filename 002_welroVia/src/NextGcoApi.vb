@@ -333,8 +333,10 @@ Public Class NextGcoApi
 
                         mLog.LogInfo("Next Api Iniciar Erro ao iniciar 1ª tentativa : " + sMsgDiag + " para o utilizador " + sLogin2, EventLogEntryType.Warning, 0, True)
 
+                        ' lErr keeps the first attempt's error, so a second session object that
+                        ' can't be created still counts as a failure.
                         mInitialized = True
-                        lErr = mNxtApi.Terminar()
+                        mNxtApi.Terminar()
 
                         If Not IsNothing(mNxtApi) Then
                             releaseObject(mNxtApi)
@@ -389,6 +391,11 @@ Public Class NextGcoApi
                         If IsNothing(mNxtParAplicacao) Then
                             IniciarApi = 2
                             sMsg = "Não foi possivel iniciar a Parametros da Aplicãção da API"
+                            ' The started session is ended and released, so a later call starts
+                            ' again from scratch.
+                            mNxtApi.Terminar()
+                            releaseObject(mNxtApi)
+                            mNxtApi = Nothing
                         Else
                             ' The flag is set only when both the session and the parameters object
                             ' exist. Terminar and a repeat IniciarApi both depend on it.
@@ -401,6 +408,11 @@ Public Class NextGcoApi
 
                     sMsg = "Erro na inicialização da API : " + ex.Message
                     IniciarApi = 1
+                    If Not IsNothing(mNxtApi) Then
+                        releaseObject(mNxtApi)
+                    End If
+                    mNxtApi = Nothing
+                    mInitialized = False
                 End Try
 
             Else

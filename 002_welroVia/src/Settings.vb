@@ -284,7 +284,7 @@ Public Class Settings
 
                         Chavea = Trim(strLin(0))
                         ' A line without "=" gives the key an empty value.
-                        Valora = IIf(UBound(strLin) < 1, "", Trim(strLin(1)))
+                        Valora = If(UBound(strLin) < 1, "", Trim(strLin(1)))
                         Valora = Trim(Valora)
 
                         ' Key matching ignores case.

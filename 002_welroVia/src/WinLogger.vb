@@ -39,7 +39,7 @@ Public Class WinLogger
     End Sub
 
     Public Sub New(ByVal LogName As String)
-        mLogFileName = cLogFileName
+        mLogFileName = LogName
         mLogAppName = "RenvaRia WS SageNext API"
         Try
             If Not EventLog.SourceExists(mLogAppName) Then EventLog.CreateEventSource(mLogAppName, mLogFileName)
