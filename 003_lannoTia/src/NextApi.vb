@@ -283,7 +283,7 @@ Public Class NextApi
                     ' Lns is cleared so the computed lines replace the caller's lines instead of
                     ' being appended after them.
                     Doc.Lns.Clear()
-                    oResult = CopyFromLinhasApiToLinhasContrato(oApiDoc, Doc) 'Atualiza Linhas com valores calculados
+                    If oResult.resType = EGRResult.EnumResultType.success Then oResult = CopyFromLinhasApiToLinhasContrato(oApiDoc, Doc) 'Atualiza Linhas com valores calculados
                 Else
                     oResult.resType = EGRResult.EnumResultType.error
                     oResult.resMessage = oApiDoc.UltimaMensagem
@@ -480,8 +480,7 @@ Public Class NextApi
 
             oDoc = Nothing
             oRes = mConnDoc.ActivaEmpresa(Empresa)
-            ' When activation does not succeed, the reply keeps resType success and an empty Docs
-            ' list.
+            ' When activation does not succeed, the reply carries its error and an empty Docs list.
             If oRes.resType = welroVia.Result.EnumResultType.success Then
                 oListaDocumentos = mConnDoc.DocumentosDoProcessoGet(Processo)
                 ' A Nothing list from the connector also produces an empty Docs list.
@@ -499,6 +498,9 @@ Public Class NextApi
                         oResult.Docs.Add(oDoc)
                     Next
                 End If
+            Else
+                oResult.resType = EGRResult.EnumResultType.error
+                oResult.resMessage = oRes.resMessage
             End If
 
 
@@ -734,9 +736,13 @@ Public Class NextApi
                     oLinhaApi.Quantidade = ln.Quantidade
                     oLinhaApi.QuantidadeOrigem = ln.Quantidade
 
-                    ' The return code only appears in the debug log. It neither stops the loop nor
-                    ' changes oResult.
+                    ' A line the API refuses makes the result an error, so the document is not
+                    ' inserted without it.
                     erro = oDocApi.AdicionaLinha(oLinhaApi)
+                    If erro <> 0 Then
+                        oResult.resType = EGRResult.EnumResultType.error
+                        oResult.resMessage = "Erro ao processar Linhas : " & oDocApi.UltimaMensagem
+                    End If
                     If mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug Then
                         slog &= vbNewLine & "Artigo : " & ln.Artigo & vbNewLine & "Armazem : " & ln.Armazem & vbNewLine & "Descrição : " & ln.ArtigoDescricao
                         slog &= vbNewLine & "PrUnit : " & ln.PrecoUnitario.ToString & vbNewLine & "Quantidade : " & ln.Quantidade.ToString & vbNewLine & "TaxaDesconto : " & ln.TaxaDesconto.ToString & vbNewLine & "Desconto Composto : " & ln.ComposicaoDesconto & vbNewLine & "Retorno Inserir Linha : " & erro.ToString
@@ -826,6 +832,10 @@ Public Class NextApi
                         oLinhaApi.QuantidadeOrigem = Convert.ToDouble(lnc(6))
 
                         erro = oDocApi.AdicionaLinha(oLinhaApi)
+                        If erro <> 0 Then
+                            oResult.resType = EGRResult.EnumResultType.error
+                            oResult.resMessage = "Erro ao processar Linhas : " & oDocApi.UltimaMensagem
+                        End If
                         If mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug Then
                             slog &= vbNewLine & "Artigo : " & oLinhaApi.Artigo
                             slog &= vbNewLine & "Armazem : " & oLinhaApi.Armazem
@@ -863,7 +873,8 @@ Public Class NextApi
     ''' Turns a compound discount such as "10+5+2" into one equivalent percentage of dPrUnit. Each
     ''' step applies to the price already reduced by the previous steps, not to the original price.
     ''' At most three "+" segments are used and any further ones are ignored. Empty segments are
-    ''' skipped, so "10++5" applies 10 and then 5. Any exception is swallowed and the result is 0.
+    ''' skipped, so "10++5" applies 10 and then 5. A segment that does not parse throws, and the
+    ''' caller reports it as a line error.
     ''' </summary>
     Private Function DescontoCompostoToDesconto(sComposicao As String, dPrUnit As Double) As Double
         Dim FinalDiscount As Double = 0
@@ -883,7 +894,7 @@ Public Class NextApi
             If oValores.Length >= 1 Then
                 If oValores(0).Length > 0 Then
                     ' Segments are parsed as Single with the current culture. A malformed segment
-                    ' throws and ends in the swallowed exception, so the rate is 0.
+                    ' throws, and the exception is passed on to the caller.
                     dDesconto = (Convert.ToSingle(oValores(0)) / 100)
                     dPrUnitD = dPrUnit - (dPrUnit * dDesconto)
                 End If
@@ -911,6 +922,7 @@ Public Class NextApi
 
 
         Catch ex As Exception
+            Throw
         End Try
 
         Return FinalDiscount

@@ -27,6 +27,7 @@ Public Class DocumentoComercial
     End Function
 
     Public Function AdicionaLinha(ByVal Linha As DocumentosGcLin) As Integer
+        If String.IsNullOrEmpty(Linha.Artigo) Then Return Erro("Linha sem artigo")
         Linha.NumeroDaLinha = Linhas.Count + 1
         Linhas.Itens.Add(Linha)
         Return 0

@@ -141,6 +141,26 @@ Public Class DocumentosTests
     End Sub
 
     <Fact>
+    Public Sub LinhaRecusadaPelaApi_DaErroENaoInsere()
+        Using Api As New NextApi
+            Dim Doc = NovoDocumento(Api)
+            Api.DocumentoAdicionarLinha(Doc, Linha("ART1", 100, 2))
+            Api.DocumentoAdicionarLinha(Doc, Linha(Nothing, 10, 1))
+            Dim Resultado = Api.DocumentoIns("GRILO", Doc)
+            Assert.Equal(EGRResult.EnumResultType.error, Resultado.resType)
+            Assert.Equal("Erro ao processar Linhas : Linha sem artigo", Resultado.resMessage)
+            Assert.Equal(0, Doc.Cab.Numero)
+
+            Doc = NovoDocumento(Api)
+            Dim Linhas = String.Join(Chr(255), {"Jante", "A1", "ART1", Chr(0), "0", "50", "1"}) & Chr(254) &
+                         String.Join(Chr(255), {"Sem artigo", "A1", "", Chr(0), "0", "5", "1"})
+            Resultado = Api.DocumentoInsEx("GRILO", Doc, Linhas)
+            Assert.Equal("Erro ao processar Linhas : Linha sem artigo", Resultado.resMessage)
+            Assert.Equal(0, Doc.Cab.Numero)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ApiRecusaOPrimeiroUtilizador_EntraOAlternativo()
         ComDefinicao("ApiUser", "",
             Sub()
