@@ -195,7 +195,7 @@ Public Class Documentos
     Public Function ApiInicializar(ByVal Empresa As String) As Result
         Dim QueryResult = New Result(Result.EnumResultType.success, "")
         Dim ErrorNumber As Long = 0
-        Dim ErrorDescription As Long = 0
+        Dim DiagnosticoErrorNumber As Long = 0
         Dim msg As String = ""
         Try
             ' Inicializa a API do next
@@ -204,7 +204,7 @@ Public Class Documentos
             ' On a non-zero code the message comes from the API diagnostics and the session is
             ' ended. This error is returned but not logged.
             If ErrorNumber <> 0 Then
-                mNxtApi.LoadNextErrorFromDiagnostico(ErrorDescription, msg)
+                mNxtApi.LoadNextErrorFromDiagnostico(DiagnosticoErrorNumber, msg)
                 ' Finaliza o objecto da Api
                 mNxtApi.Terminar()
                 QueryResult.resType = Result.EnumResultType.error

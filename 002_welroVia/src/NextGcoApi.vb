@@ -117,7 +117,6 @@ Public Class NextGcoApi
     Public Function NextDocumentoAlocar() As Object
 
         Dim oDoc As Object = Nothing
-        Dim lErr As Long = 0
 
         mLog.LogInfo("NextDocumentoAlocar Inicio ", mSettings.TipoLog = Settings.EnumTipoLog.EmDebug)
 
@@ -135,7 +134,6 @@ Public Class NextGcoApi
     Public Function NextDocumentoLinhaAlocar() As Object
 
         Dim oDocLin As Object = Nothing
-        Dim lErr As Long = 0
 
         mLog.LogInfo("NextDocumentoLinhaAlocar Inicio ", mSettings.TipoLog = Settings.EnumTipoLog.EmDebug)
 
@@ -196,9 +194,6 @@ Public Class NextGcoApi
     Public Function NextDocumentoFinalizar(ByRef oDoc As Object, ByVal iOrigem As Integer, ByVal bCriar As Boolean, ByVal bFinalizar As Boolean, ByRef sMsg As String) As Boolean
         NextDocumentoFinalizar = False
         Dim lErr As Long
-        Dim oDoc1 As Object
-
-        oDoc1 = Nothing
         Try
 
             ' Origem has to be set before Validar. Insert or change runs only if validation
@@ -446,8 +441,7 @@ Public Class NextGcoApi
             If Not IsNothing(mNxtApi) Then
 
                 Try
-                    Dim iErr As Long = 0
-                    iErr = mNxtApi.Terminar()
+                    mNxtApi.Terminar()
                     releaseObject(mNxtApi)
                     releaseObject(mNxtParAplicacao)
                     mInitialized = False
@@ -479,7 +473,7 @@ Public Class NextGcoApi
     End Sub
 
     Public Function CreateNextApiObject(ByVal sObjectName As String) As Object
-        Dim oObja As Object = Nothing
+        Dim oObj As Object = Nothing
         Dim sTipo As String
         Dim iPos As Integer
         Dim sAPiName As String = String.Empty
@@ -500,17 +494,17 @@ Public Class NextGcoApi
                 sTipo = IIf(UCase(sTipo) = "BASENEXT", "Base100C", sTipo)
 
                 sAPiName = cSageAPINameV100C + "." + sTipo
-                oObja = CreateObject(sAPiName)
+                oObj = CreateObject(sAPiName)
 
             Catch ex As Exception
                 mLog.LogInfo("Erro ao instânciar na NEXT API o objecto " + sObjectName + "Mensagem " + ex.Message + " Erro Nº --->" + ex.HResult.ToString + "<--", EventLogEntryType.Error, 1, True)
-                oObja = Nothing
+                oObj = Nothing
             End Try
         End If
 
         mLog.LogInfo("CreateNextApiObject Fim " + sObjectName, EventLogEntryType.Information, 0, mSettings.TipoLog = Settings.EnumTipoLog.EmDebug)
 
-        Return oObja
+        Return oObj
 
     End Function
     Private mPercNxtLog As String = ""
@@ -537,12 +531,12 @@ Public Class NextGcoApi
                        Select el
 
                 If eErr.Count > 0 Then
-                    Dim xxErr As XElement = eErr.First
+                    Dim xErro As XElement = eErr.First
 
                     ' A missing NUM yields 0. Non-numeric text throws, is logged, and leaves
                     ' sErrTxt empty.
-                    lErrNum = Convert.ToInt64(xxErr.Descendants("NUM").Value)
-                    sErrTxt = xxErr.Descendants("MSG").Value
+                    lErrNum = Convert.ToInt64(xErro.Descendants("NUM").Value)
+                    sErrTxt = xErro.Descendants("MSG").Value
 
                 Else
 

@@ -182,7 +182,6 @@ Public Class Settings
     Private Sub LerConfigExternal()
         Dim xmldoc As New System.Xml.XmlDocument
         Dim nodeList As System.Xml.XmlNodeList
-        Dim cKey As String
         Dim XmlPath As String = ""
         XmlPath = CurDir()
         xmldoc.Load(XmlPath + "\GestArm_Eg.EXE.Config")
@@ -192,7 +191,6 @@ Public Class Settings
             Dim attributes As XmlAttributeCollection = node.Attributes
             ' Relies on attribute position: the key must be the first attribute and the value the
             ' second. A node with fewer than two attributes throws.
-            cKey = attributes(0).Value
             ' Unknown keys are ignored. A key that appears twice keeps its last value.
             Select Case attributes(0).Value
                 Case "ApiUser"
@@ -279,16 +277,15 @@ Public Class Settings
                     If Len(Trim(LinhaAux)) > 0 Then
                         Dim strLin As String() = Split(LinhaAux, "=")
 
-                        Dim Valora As String
-                        Dim Chavea As String
+                        Dim Valor As String
+                        Dim Chave As String
 
-                        Chavea = Trim(strLin(0))
+                        Chave = Trim(strLin(0))
                         ' A line without "=" gives the key an empty value.
-                        Valora = If(UBound(strLin) < 1, "", Trim(strLin(1)))
-                        Valora = Trim(Valora)
+                        Valor = If(UBound(strLin) < 1, "", Trim(strLin(1)))
 
                         ' Key matching ignores case.
-                        If LCase(Chavea) = cNextWinComandoPercImg Then PerImg = Valora
+                        If LCase(Chave) = cNextWinComandoPercImg Then PerImg = Valor
                     End If
                 Next
             End If
