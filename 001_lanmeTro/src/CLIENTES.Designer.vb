@@ -5,7 +5,7 @@ Imports System.ComponentModel.DataAnnotations
 Imports System.ComponentModel.DataAnnotations.Schema
 
 Public Class CLIENTES
-#Region "Primitve Properties"
+#Region "Primitive Properties"
 
     Public Property CODIGO As String
     Public Property NUMERO As Integer
