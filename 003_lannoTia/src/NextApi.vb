@@ -251,27 +251,25 @@ Public Class NextApi
                 If error_ = 0 Then
                     error_ = oApiDoc.Inserir
                     If error_ = 0 Then
-                        If True Then
 #Region "Finaliza Documento"
-                            ' The key of the inserted document is read before oApiDoc is released.
-                            ' After the release, the object is replaced and these fields are gone.
-                            Dim TipoDoc As String = oApiDoc.cab.TipoDocumento
-                            Dim NumDocInt As Integer = oApiDoc.cab.NossoNoDocumento
-                            Dim Serie As String = oApiDoc.cab.Serie
-                            Dim ano As Integer = oApiDoc.cab.ano
+                        ' The key of the inserted document is read before oApiDoc is released.
+                        ' After the release, the object is replaced and these fields are gone.
+                        Dim TipoDoc As String = oApiDoc.cab.TipoDocumento
+                        Dim NumDocInt As Integer = oApiDoc.cab.NossoNoDocumento
+                        Dim Serie As String = oApiDoc.cab.Serie
+                        Dim ano As Integer = oApiDoc.cab.ano
 
-                            ' Finalizar runs on a freshly allocated object and finds the document
-                            ' by year, type, series and number, not through the object that was
-                            ' inserted.
-                            mConnDoc.DocComLibertar(oApiDoc)
-                            oApiDoc = mConnDoc.DocComAlocar
-                            error_ = oApiDoc.Finalizar(ano, TipoDoc, Serie, NumDocInt)
+                        ' Finalizar runs on a freshly allocated object and finds the document
+                        ' by year, type, series and number, not through the object that was
+                        ' inserted.
+                        mConnDoc.DocComLibertar(oApiDoc)
+                        oApiDoc = mConnDoc.DocComAlocar
+                        error_ = oApiDoc.Finalizar(ano, TipoDoc, Serie, NumDocInt)
 #End Region
 
-                            If error_ <> 0 Then
-                                oResult.resType = EGRResult.EnumResultType.error
-                                oResult.resMessage = "DocumentoInsEx Erro : " & oApiDoc.UltimaMensagem
-                            End If
+                        If error_ <> 0 Then
+                            oResult.resType = EGRResult.EnumResultType.error
+                            oResult.resMessage = "DocumentoInsEx Erro : " & oApiDoc.UltimaMensagem
                         End If
                     End If
                 End If
@@ -582,23 +580,21 @@ Public Class NextApi
                     error_ = oApiDoc.Inserir
                     mLog.LogInfo("XXXX  2 " & error_.ToString, EventLogEntryType.Information, 22800, True)
                     If error_ = 0 Then
-                        If True Then
 #Region "Finaliza Documento"
-                            Dim TipoDoc As String = oApiDoc.cab.TipoDocumento
-                            Dim NumDocInt As Integer = oApiDoc.cab.NossoNoDocumento
-                            Dim Serie As String = oApiDoc.cab.Serie
-                            Dim ano As Integer = oApiDoc.cab.ano
+                        Dim TipoDoc As String = oApiDoc.cab.TipoDocumento
+                        Dim NumDocInt As Integer = oApiDoc.cab.NossoNoDocumento
+                        Dim Serie As String = oApiDoc.cab.Serie
+                        Dim ano As Integer = oApiDoc.cab.ano
 
-                            mConnDoc.DocComLibertar(oApiDoc)
-                            oApiDoc = mConnDoc.DocComAlocar
-                            error_ = oApiDoc.Finalizar(ano, TipoDoc, Serie, NumDocInt)
+                        mConnDoc.DocComLibertar(oApiDoc)
+                        oApiDoc = mConnDoc.DocComAlocar
+                        error_ = oApiDoc.Finalizar(ano, TipoDoc, Serie, NumDocInt)
 #End Region
 
-                            mLog.LogInfo("XXXX  3 " & error_.ToString, EventLogEntryType.Information, 22800, True)
-                            If error_ <> 0 Then
-                                oResult.resType = EGRResult.EnumResultType.error
-                                oResult.resMessage = "DocumentoInsEx Erro : " & oApiDoc.UltimaMensagem
-                            End If
+                        mLog.LogInfo("XXXX  3 " & error_.ToString, EventLogEntryType.Information, 22800, True)
+                        If error_ <> 0 Then
+                            oResult.resType = EGRResult.EnumResultType.error
+                            oResult.resMessage = "DocumentoInsEx Erro : " & oApiDoc.UltimaMensagem
                         End If
 
                     End If
@@ -782,7 +778,7 @@ Public Class NextApi
         Dim slog As String = String.Empty
 
         mLog.LogInfo("CopyFromLinhasContratoEmStringToLinhasApi Inicio", EventLogEntryType.Warning, 0, mSettings.TipoLog = welroVia.Settings.EnumTipoLog.Debug)
-        Dim sieps() As String
+        Dim sRegistos() As String
         Dim lnc() As String
         Try
 
@@ -790,11 +786,11 @@ Public Class NextApi
             ' The field order is 0 description, 1 warehouse, 2 article, 3 discount composition, 4
             ' discount rate, 5 unit price and 6 quantity. A record with fewer than seven fields
             ' throws here, and the whole call returns an error.
-            sieps = sLinhas.Split(Chr(254))
-            For pos = 0 To sieps.Length - 1
+            sRegistos = sLinhas.Split(Chr(254))
+            For pos = 0 To sRegistos.Length - 1
                 ' Empty records are skipped, so a leading or trailing Chr(254) adds no line.
-                If sieps(pos).Length > 0 Then
-                    lnc = sieps(pos).Split(Chr(255))
+                If sRegistos(pos).Length > 0 Then
+                    lnc = sRegistos(pos).Split(Chr(255))
                     oLinhaApi = mConnDoc.DocComLinhaAlocar
                     If Not IsNothing(oLinhaApi) Then
 
@@ -888,42 +884,36 @@ Public Class NextApi
         If sComposicao.Length = 0 Then Return FinalDiscount
         If dPrUnit = 0 Then Return FinalDiscount
 
-        Try
-            oValores = sComposicao.Split("+")
-            dPrUnitD = dPrUnit
-            If oValores.Length >= 1 Then
-                If oValores(0).Length > 0 Then
-                    ' Segments are parsed as Single with the current culture. A malformed segment
-                    ' throws, and the exception is passed on to the caller.
-                    dDesconto = (Convert.ToSingle(oValores(0)) / 100)
-                    dPrUnitD = dPrUnit - (dPrUnit * dDesconto)
-                End If
+        oValores = sComposicao.Split("+")
+        dPrUnitD = dPrUnit
+        If oValores.Length >= 1 Then
+            If oValores(0).Length > 0 Then
+                ' Segments are parsed as Single with the current culture. A malformed segment
+                ' throws, and the exception is passed on to the caller.
+                dDesconto = (Convert.ToSingle(oValores(0)) / 100)
+                dPrUnitD = dPrUnit - (dPrUnit * dDesconto)
             End If
+        End If
 
-            If oValores.Length >= 2 Then
-                If oValores(1).Length > 0 Then
-                    dDesconto = (Convert.ToSingle(oValores(1)) / 100)
-                    dPrUnitD -= dPrUnitD * dDesconto
-                End If
+        If oValores.Length >= 2 Then
+            If oValores(1).Length > 0 Then
+                dDesconto = (Convert.ToSingle(oValores(1)) / 100)
+                dPrUnitD -= dPrUnitD * dDesconto
             End If
+        End If
 
-            If oValores.Length >= 3 Then
-                If oValores(2).Length > 0 Then
-                    dDesconto = (Convert.ToSingle(oValores(2)) / 100)
-                    dPrUnitD -= dPrUnitD * dDesconto
-                End If
+        If oValores.Length >= 3 Then
+            If oValores(2).Length > 0 Then
+                dDesconto = (Convert.ToSingle(oValores(2)) / 100)
+                dPrUnitD -= dPrUnitD * dDesconto
             End If
+        End If
 
 
-            ' Example: for "10+5" on a price of 100, dPrUnitD goes 100 → 90 → 85.5, so
-            ' dValorDesconto is 85.5 and the equivalent single rate is 100 - 85.5 = 14.5, not 15.
-            dValorDesconto = ((dPrUnitD * 100) / dPrUnit)
-            FinalDiscount = 100 - dValorDesconto
-
-
-        Catch ex As Exception
-            Throw
-        End Try
+        ' Example: for "10+5" on a price of 100, dPrUnitD goes 100 → 90 → 85.5, so
+        ' dValorDesconto is 85.5 and the equivalent single rate is 100 - 85.5 = 14.5, not 15.
+        dValorDesconto = ((dPrUnitD * 100) / dPrUnit)
+        FinalDiscount = 100 - dValorDesconto
 
         Return FinalDiscount
 
