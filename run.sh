@@ -9,7 +9,7 @@ case "${1:-}" in
 esac
 cd "$(dirname "$0")"
 ROOT=$PWD
-CONFIG=003_lannoTia/host/App.config
+CONFIG=lannoTia/host/App.config
 setting() { sed -n "s/.*key=\"$1\" value=\"\([^\"]*\)\".*/\1/p" "$CONFIG"; }
 SERVER=$(setting SqlServer)
 PORT=${SERVER#*,}
@@ -43,7 +43,7 @@ start_db() {
   sql -e "CREATE USER '$SQL_USER'@'127.0.0.1' IDENTIFIED BY '$SQL_PASSWORD'"
   for DB in "$(setting SqlBaseDadosPOR)" "$(setting SqlBaseDadosESP)"; do
     sql -e "CREATE DATABASE $DB CHARACTER SET utf8mb4; GRANT ALL ON $DB.* TO '$SQL_USER'@'127.0.0.1'"
-    sql "$DB" <001_lanmeTro/db/NextGc.sql
+    sql "$DB" <lanmeTro/db/NextGc.sql
   done
 }
 
@@ -60,6 +60,6 @@ case "${1:-}" in
     exit $STATUS
     ;;
   start)
-    exec mono 003_lannoTia/host/bin/Debug/net48/NextApiHost.exe
+    exec mono lannoTia/host/bin/Debug/net48/NextApiHost.exe
     ;;
 esac
