@@ -798,14 +798,14 @@ Public Class NextApi
                         oLinhaApi.Artigo = lnc(2)
                         ' Chr(0) in a field means "not given". The property is left unset, so the
                         ' value from SugereValoresLin, or its absence, stands.
-                        If lnc(1) = Chr(0) Then
+                        If lnc(1) = vbNullChar Then
                         Else
                             oLinhaApi.Armazem = lnc(1)
                         End If
 
                         oDocApi.SugereValoresLin(oLinhaApi, True, True, True, False, True, False, True)
 
-                        If lnc(0) = Chr(0) Then
+                        If lnc(0) = vbNullChar Then
                         Else
                             oLinhaApi.Descricao = lnc(0)
                         End If
@@ -814,7 +814,7 @@ Public Class NextApi
                         oLinhaApi.TaxaDesconto = lnc(4)
                         ' Field 4 is the rate used when there is no composition. When field 3 is
                         ' present, its derived rate replaces field 4.
-                        If lnc(3) = Chr(0) Then
+                        If lnc(3) = vbNullChar Then
                             oLinhaApi.TaxaDesconto = lnc(4)
                         Else
                             oLinhaApi.Desconto = lnc(3)

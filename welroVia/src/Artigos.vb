@@ -40,7 +40,7 @@ Public Class Artigos
             QueryResult.resType = Result.EnumResultType.error
             QueryResult.resMessage = "ActivaEmpresa Erro : " + ex.Message
             If Not IsNothing(ex.InnerException) Then
-                QueryResult.resMessage += Chr(13) + Chr(10) + "Inner : " + ex.InnerException.Message
+                QueryResult.resMessage += vbCrLf + "Inner : " + ex.InnerException.Message
             End If
             mLog.LogInfo(QueryResult.resMessage, EventLogEntryType.Error, Nothing, True)
         End Try

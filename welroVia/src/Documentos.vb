@@ -71,7 +71,7 @@ Public Class Documentos
             QueryResult.resType = Result.EnumResultType.error
             QueryResult.resMessage = "ActivaEmpresa Erro : " + ex.Message
             If Not IsNothing(ex.InnerException) Then
-                QueryResult.resMessage += Chr(13) + Chr(10) + "Inner : " + ex.InnerException.Message
+                QueryResult.resMessage += vbCrLf + "Inner : " + ex.InnerException.Message
             End If
             mLog.LogInfo(QueryResult.resMessage, EventLogEntryType.Error, Nothing, True)
         End Try
@@ -140,7 +140,7 @@ Public Class Documentos
         Catch ex As Exception
             msg = "Documentos::DocumentosDoProcessoGet Erro: " + ex.Message
             If Not IsNothing(ex.InnerException) Then
-                msg += Chr(13) + Chr(10) + "Inner : " + ex.InnerException.Message
+                msg += vbCrLf + "Inner : " + ex.InnerException.Message
             End If
             mLog.LogInfo(msg, EventLogEntryType.Error, Nothing, True)
         End Try

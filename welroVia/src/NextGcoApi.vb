@@ -335,8 +335,6 @@ Public Class NextGcoApi
 
                         If Not IsNothing(mNxtApi) Then
                             releaseObject(mNxtApi)
-                        Else
-
                         End If
                         mInitialized = False
 
@@ -538,8 +536,6 @@ Public Class NextGcoApi
                     lErrNum = Convert.ToInt64(xErro.Descendants("NUM").Value)
                     sErrTxt = xErro.Descendants("MSG").Value
 
-                Else
-
                 End If
 
             End If
@@ -548,9 +544,6 @@ Public Class NextGcoApi
         Catch ex As Exception
 
             mLog.LogInfo("Erro ao ler diagnostico da API " + sFDiagnostico + "Mensagem " + ex.Message + " Erro Nº --->" + ex.HResult.ToString + "<--", EventLogEntryType.Error, 1, True)
-        Finally
-
-
         End Try
 
     End Sub
